@@ -23,7 +23,7 @@ Public Class frmConfig
         End If
     End Sub
 
-    Private Sub DetailView1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub DetailView1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles DetailView1.KeyUp
         'Tab navigation
         Dim sCurrentFocus As String
         If e.KeyCode = Keys.Enter Or e.KeyCode = Keys.Down Then

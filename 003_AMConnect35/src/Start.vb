@@ -462,7 +462,7 @@ Module Start
         Try
             ' autoRDP.exe must sit in the same folder as this executable. Errors are shown, not
             ' rethrown, so Main still exits normally.
-            sPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase)
+            sPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location)
             System.Diagnostics.Process.Start(sPath & "\autoRDP.exe", "")
 
         Catch ex As Exception
@@ -577,6 +577,19 @@ Module Start
                 ' We should stop the functionality for now
                 bIsDataWedgeInstalled = False
                 Return bIsDataWedgeInstalled
+            End If
+
+            ' Customise the live profile when it does not hold the preferred InterChar
+            sError = "3.4"
+            LoadDataWedgeSettings()
+
+            sError = "3.5"
+            If (CheckDataWedgeXmlConfigFile(m_sDataWedgeFoundLocation & m_sDataWedgeSettingsFile) = False) Then
+                sError = "3.6"
+                StopDataWedge()
+
+                sError = "3.7"
+                WriteDataWedgeConfigFile(m_sDataWedgeFoundLocation & m_sDataWedgeSettingsFile, m_sDataWedgeSettingBeepFreq, m_sDataWedgeSettingBeepTime, m_sDataWedgeSettingBeepVol, m_sDataWedgeSettingInterChar, m_bDataWedgeSettingOverrideConfig)
             End If
 
             sError = "3.9"
