@@ -12,6 +12,9 @@ standin="$root/stubs/StandIn/bin/Debug/net48/StandIn.exe"
 [ $# -gt 0 ] || set -- "$root/003_AMConnect35/src/bin/Debug/net48"
 
 mkdir -p /Application /Windows/DataWedge/Config/Profiles
+# The handheld's names ignore case; File.Copy does not go through MONO_IOMAP's case folding.
+ln -sfn /Application /application
+ln -sfn /Windows /windows
 install -m 755 "$standin" /Windows/DataWedge/DataWedge.exe
 for name in wceload wpctsc ctlpnl; do
     install -m 755 "$standin" "/Windows/$name.exe"

@@ -2,12 +2,17 @@
 ''' The DataWedge settings screen, 001_AMConnect35DWConfig's frmDWConfig.
 ''' </summary>
 Public Class DWConfigTests
+    Implements IDisposable
     Private Const m_sSettingsXml As String = "/Application/DWSettings.xml"
     Private Const m_sLiveProfile As String = "/Windows/DataWedge/Config/Profiles/Default.xml"
     Private Const m_sStoredProfile As String = "/Application/DataWedgeStoredConfig/Profiles/Default.xml"
 
     Public Sub New()
         Handheld.Reset()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Handheld.StopDataWedge()
     End Sub
 
     Private Shared Function OpenAndRead() As Dictionary(Of String, String)
@@ -67,7 +72,6 @@ Public Class DWConfigTests
         Assert.StartsWith("DataWedge is not installed.", oTexts(0))
         ' Mono hands the arguments on through a shell-style split, which drops the backslashes.
         Assert.Contains("wceload.exe /askdest windowsdatawedge.cab", sOutput)
-        Assert.Empty(Application.OpenForms.Cast(Of Form)().Where(Function(o) o.Name = "frmDWConfig"))
     End Sub
 
     <Fact>

@@ -111,26 +111,7 @@ Public Module Handheld
     ''' p_sAnswers ("OK" once they run out); the texts of the message boxes are returned.
     ''' </summary>
     Public Function RunUi(ByVal p_oAction As Action, ByVal ParamArray p_sAnswers As String()) As List(Of String)
-        Dim oTexts As New List(Of String)
-        Dim oAnswers As New Queue(Of String)(p_sAnswers)
-        Dim oError As Exception = Nothing
-        Dim oThread As New Thread(
-            Sub()
-                Dim oTimer As New Windows.Forms.Timer() With {.Interval = 200}
-                AddHandler oTimer.Tick, Sub() AnswerMessageBox(oTexts, oAnswers)
-                oTimer.Start()
-                Try
-                    p_oAction()
-                Catch ex As Exception
-                    oError = ex
-                End Try
-                oTimer.Dispose()
-            End Sub)
-        oThread.SetApartmentState(ApartmentState.STA)
-        oThread.Start()
-        Assert.True(oThread.Join(60000), "the UI thread did not end")
-        If oError IsNot Nothing Then Throw New Exception("RunUi() unable to complete operation.", oError)
-        Return oTexts
+        Return RunUi(p_oAction, Nothing, Nothing, p_sAnswers)
     End Function
 
     ''' <summary>
@@ -138,23 +119,52 @@ Public Module Handheld
     ''' the screen is closed with its Close button.
     ''' </summary>
     Public Function RunMain(ByVal p_oMain As Action, ByVal p_sFormName As String, ByVal p_oWhileOpen As Action(Of Form), ByVal ParamArray p_sAnswers As String()) As List(Of String)
-        Return RunUi(
-            Sub()
-                Dim oTimer As New Windows.Forms.Timer() With {.Interval = 300}
-                AddHandler oTimer.Tick,
-                    Sub()
-                        Dim oForm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(o) o.Name = p_sFormName AndAlso o.Visible)
-                        If oForm Is Nothing Then Return
-                        oTimer.Stop()
-                        p_oWhileOpen(oForm)
-                        Click(oForm, "btnCancel")
-                    End Sub
-                oTimer.Start()
-                p_oMain()
-                oTimer.Dispose()
-            End Sub, p_sAnswers)
+        Return RunUi(p_oMain, p_sFormName, p_oWhileOpen, p_sAnswers)
     End Function
 
+    Private Function RunUi(ByVal p_oAction As Action, ByVal p_sFormName As String, ByVal p_oWhileOpen As Action(Of Form), ByVal p_sAnswers As String()) As List(Of String)
+        Dim oTexts As New List(Of String)
+        Dim oAnswers As New Queue(Of String)(p_sAnswers)
+        Dim oSeen As New HashSet(Of Form)
+        Dim oError As Exception = Nothing
+        Dim oThread As New Thread(
+            Sub()
+                Try
+                    p_oAction()
+                Catch ex As Exception
+                    oError = ex
+                End Try
+            End Sub)
+        oThread.SetApartmentState(ApartmentState.STA)
+        oThread.Start()
+        Dim oWatch As Stopwatch = Stopwatch.StartNew()
+        Do Until oThread.Join(200)
+            Assert.True(oWatch.ElapsedMilliseconds < 60000, "the UI thread did not end")
+            Dim oForms As Form()
+            Try
+                oForms = Application.OpenForms.Cast(Of Form)().ToArray()
+            Catch ex As InvalidOperationException
+                Continue Do
+            End Try
+            For Each oForm As Form In oForms.Where(Function(o) o.Visible AndAlso o.IsHandleCreated AndAlso Not oSeen.Contains(o))
+                If oForm.GetType().Name = "MessageBoxForm" Then
+                    oSeen.Add(oForm)
+                    oTexts.Add(CStr(GetMember(oForm, "msgbox_text")))
+                    Dim sAnswer As String = If(oAnswers.Count > 0, oAnswers.Dequeue(), "OK")
+                    Dim oButton As Button = DirectCast(GetMember(oForm, "buttons"), Button()).First(Function(o) o IsNot Nothing AndAlso o.Text = sAnswer)
+                    oForm.BeginInvoke(New Action(AddressOf oButton.PerformClick))
+                ElseIf oForm.Name = p_sFormName Then
+                    oSeen.Add(oForm)
+                    oForm.BeginInvoke(New Action(Sub()
+                                                     p_oWhileOpen(oForm)
+                                                     Click(oForm, "btnCancel")
+                                                 End Sub))
+                End If
+            Next
+        Loop
+        If oError IsNot Nothing Then Throw New Exception("RunUi() unable to complete operation.", oError)
+        Return oTexts
+    End Function
     ''' <summary>
     ''' The text of each row of a screen's detail view, with "Focus" naming the focused row.
     ''' </summary>
@@ -164,17 +174,6 @@ Public Module Handheld
         oRows("Focus") = If(oView.Focused, oView.SelectedItem.Name, String.Empty)
         Return oRows
     End Function
-
-    Private Sub AnswerMessageBox(ByVal p_oTexts As List(Of String), ByVal p_oAnswers As Queue(Of String))
-        For Each oForm As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form)().ToArray()
-            If oForm.GetType().Name = "MessageBoxForm" AndAlso oForm.Visible Then
-                p_oTexts.Add(CStr(GetMember(oForm, "msgbox_text")))
-                Dim sAnswer As String = If(p_oAnswers.Count > 0, p_oAnswers.Dequeue(), "OK")
-                Dim oButtons As Windows.Forms.Button() = GetMember(oForm, "buttons")
-                oButtons.First(Function(o) o IsNot Nothing AndAlso o.Text = sAnswer).PerformClick()
-            End If
-        Next
-    End Sub
 
     ''' <summary>
     ''' A field or property by name, Private and Friend ones included.

@@ -10,7 +10,7 @@ Public Class frmSplash
         lblVersion.Text = "v" & System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString
         ' Counted from the program's start, so the splash has closed before Main's three-second
         ' pause ends: Main's thread cannot close a dialog on this thread.
-        tmrClose.Interval = Math.Max(1, 3000 - CInt((Now - Process.GetCurrentProcess().StartTime).TotalMilliseconds))
+        tmrClose.Interval = CInt(Math.Min(3000, Math.Max(1, 3000 - (Now - Process.GetCurrentProcess().StartTime).TotalMilliseconds)))
         tmrClose.Enabled = True
     End Sub
 
