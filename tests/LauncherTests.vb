@@ -32,13 +32,9 @@ Public Class LauncherTests
     <Fact>
     Public Sub Launcher_WithGoodSettings_WritesTheConnectionAndStartsTheLogin()
         WriteSettings(m_sSettingsXml, GoodSettings("rds01:3390"))
-        Dim oInfo As New ProcessStartInfo("mono", """" & TestFolder & "/AMConnect35.exe""") With {.WorkingDirectory = "/Windows", .UseShellExecute = False}
 
-        Dim sOutput As String = CaptureOutput(Sub()
-                                                  Using oLauncher As Process = Process.Start(oInfo)
-                                                      Assert.True(oLauncher.WaitForExit(30000), "the launcher did not end")
-                                                  End Using
-                                              End Sub, "autoRDP.exe")
+        Dim sOutput As String = StartLauncher("mono", String.Empty, "autoRDP.exe", Sub()
+                                                                                    End Sub)
 
         Assert.Contains("autoRDP.exe", sOutput)
         Assert.Single(DataWedgeProcesses())
@@ -65,30 +61,40 @@ Public Class LauncherTests
     <Fact>
     Public Sub Launcher_WithClockBefore2015_SendsTheUserToTheDatePage()
         WriteSettings(m_sSettingsXml, GoodSettings("rds01"))
-        Dim oInfo As New ProcessStartInfo("faketime", """2014-06-01 10:00:00"" mono """ & TestFolder & "/AMConnect35.exe""") With {.WorkingDirectory = "/Windows", .UseShellExecute = False}
-        oInfo.EnvironmentVariables("FAKETIME_DONT_FAKE_MONOTONIC") = "1"
-
-        Dim sOutput As String = CaptureOutput(
+        Dim sOutput As String = StartLauncher("faketime", """2014-06-01 10:00:00"" mono ", "ctlpnl.exe",
             Sub()
-                Using oLauncher As Process = Process.Start(oInfo)
-                    ' The message box is captioned with the version; the user answers it with Enter.
-                    Dim sWindow As String = String.Empty
-                    Dim oWatch As Stopwatch = Stopwatch.StartNew()
-                    Do While sWindow = String.Empty AndAlso oWatch.ElapsedMilliseconds < 30000
-                        Thread.Sleep(500)
-                        sWindow = Xdotool("search --maxdepth 1 --name ^v[0-9.]+$")
-                    Loop
-                    Thread.Sleep(1000)
-                    Xdotool("key --window " & sWindow & " Return")
-                    Dim bEnded As Boolean = oLauncher.WaitForExit(30000)
-                    If Not bEnded Then Process.Start("pkill", "-f AMConnect35.exe").WaitForExit()
-                    Assert.True(bEnded, "the launcher did not end")
-                End Using
-            End Sub, "ctlpnl.exe")
+                ' The message box is captioned with the version; the user answers it with Enter.
+                Dim sWindow As String = String.Empty
+                Dim oWatch As Stopwatch = Stopwatch.StartNew()
+                Do While sWindow = String.Empty AndAlso oWatch.ElapsedMilliseconds < 30000
+                    Thread.Sleep(500)
+                    sWindow = Xdotool("search --maxdepth 1 --name ^v[0-9.]+$")
+                Loop
+                Thread.Sleep(1000)
+                Xdotool("key --window " & sWindow & " Return")
+            End Sub)
 
         Assert.Contains("ctlpnl.exe Windowscplmain.cpl,13", sOutput)
         Assert.False(File.Exists(m_sRdp))
     End Sub
+
+    ''' <summary>
+    ''' Runs the launcher as the handheld user does, in \Windows, through p_sCommand; gives what the
+    ''' programs that it starts print. The launcher must end within 30 s of p_oWhileRunning.
+    ''' </summary>
+    Private Shared Function StartLauncher(ByVal p_sCommand As String, ByVal p_sArgs As String, ByVal p_sExpected As String, ByVal p_oWhileRunning As Action) As String
+        Dim oInfo As New ProcessStartInfo(p_sCommand, p_sArgs & """" & TestFolder & "/AMConnect35.exe""") With {.WorkingDirectory = "/Windows", .UseShellExecute = False}
+        oInfo.EnvironmentVariables("FAKETIME_DONT_FAKE_MONOTONIC") = "1"
+        Return CaptureOutput(
+            Sub()
+                Using oLauncher As Process = Process.Start(oInfo)
+                    p_oWhileRunning()
+                    Dim bEnded As Boolean = oLauncher.WaitForExit(30000)
+                    If Not bEnded Then Process.Start("pkill", "-f AMConnect35.exe").WaitForExit()
+                    Assert.True(bEnded, "the launcher did not end")
+                End Using
+            End Sub, p_sExpected)
+    End Function
 
     Private Shared Function Xdotool(ByVal p_sArgs As String) As String
         Dim oInfo As New ProcessStartInfo("xdotool", p_sArgs) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
@@ -169,13 +175,17 @@ Public Class LauncherTests
     Public Sub DataWedgeCustomizationLogic_RewritesTheProfileOnlyWhenInterCharDiffers()
         Dim oSettings As New Dictionary(Of String, String) From {{"BeepFreq", "2500"}, {"BeepTime", "150"}, {"BeepVol", "2"}, {"InterChar", "45"}, {"OverrideConfig", "True"}}
         WriteSettings("/Application/DWSettings.xml", oSettings)
+        Dim iRunning As Integer = Process.Start("/Windows/DataWedge/DataWedge.exe").Id
+        Thread.Sleep(500)
 
         RunUi(Sub() Assert.True(CallMember(m_oStart, "DataWedgeCustomizationLogic")))
 
         Dim oProfile As Xml.Linq.XDocument = Xml.Linq.XDocument.Load(m_sLiveProfile)
         Assert.Equal("45", oProfile.Descendants("InterChar").Single().Value)
         Assert.Equal("2500", oProfile.Descendants("GoodDecode").Single().Element("Beeper").Element("Freq").Value)
-        Assert.Single(DataWedgeProcesses())
+        ' DataWedge was stopped for the rewrite and started again.
+        Assert.NotEqual(iRunning, DataWedgeProcesses().Single().Id)
+        iRunning = DataWedgeProcesses().Single().Id
 
         oSettings("BeepFreq") = "3000"
         WriteSettings("/Application/DWSettings.xml", oSettings)
@@ -184,5 +194,6 @@ Public Class LauncherTests
         RunUi(Sub() Assert.True(CallMember(m_oStart, "DataWedgeCustomizationLogic")))
 
         Assert.Equal(sProfile, File.ReadAllText(m_sLiveProfile))
+        Assert.Equal(iRunning, DataWedgeProcesses().Single().Id)
     End Sub
 End Class
