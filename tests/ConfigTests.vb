@@ -2,16 +2,8 @@
 ''' The connection settings screen, 002_AMConnect35Config's frmConfig.
 ''' </summary>
 Public Class ConfigTests
-    Implements IDisposable
+    Inherits HandheldTests
     Private Const m_sSettingsXml As String = "/Application/WMSettings.xml"
-
-    Public Sub New()
-        Handheld.Reset()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Handheld.StopDataWedge()
-    End Sub
 
     Private Shared Function Row(ByVal p_oForm As Form, ByVal p_sName As String) As Resco.Controls.DetailView.Item
         Return DirectCast(GetMember(p_oForm, "DetailView1"), Resco.Controls.DetailView.DetailView).Items(p_sName)

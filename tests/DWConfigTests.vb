@@ -2,18 +2,10 @@
 ''' The DataWedge settings screen, 001_AMConnect35DWConfig's frmDWConfig.
 ''' </summary>
 Public Class DWConfigTests
-    Implements IDisposable
+    Inherits HandheldTests
     Private Const m_sSettingsXml As String = "/Application/DWSettings.xml"
     Private Const m_sLiveProfile As String = "/Windows/DataWedge/Config/Profiles/Default.xml"
     Private Const m_sStoredProfile As String = "/Application/DataWedgeStoredConfig/Profiles/Default.xml"
-
-    Public Sub New()
-        Handheld.Reset()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Handheld.StopDataWedge()
-    End Sub
 
     Private Shared Function OpenAndRead() As Dictionary(Of String, String)
         Dim oRows As Dictionary(Of String, String) = Nothing

@@ -227,3 +227,18 @@ Public Module Handheld
         DirectCast(GetMember(p_oForm, p_sButton), Windows.Forms.Button).PerformClick()
     End Sub
 End Module
+
+''' <summary>
+''' Each test starts on a fresh handheld and leaves no DataWedge running.
+''' </summary>
+Public MustInherit Class HandheldTests
+    Implements IDisposable
+
+    Public Sub New()
+        Handheld.Reset()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Handheld.StopDataWedge()
+    End Sub
+End Class

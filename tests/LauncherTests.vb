@@ -2,19 +2,11 @@
 ''' The launcher, 003_AMConnect35's Module Start.
 ''' </summary>
 Public Class LauncherTests
-    Implements IDisposable
+    Inherits HandheldTests
     Private Const m_sSettingsXml As String = "/Application/WMSettings.xml"
     Private Const m_sRdp As String = "/Windows/default_FenbeNex.rdp"
     Private Const m_sLiveProfile As String = "/Windows/DataWedge/Config/Profiles/Default.xml"
     Private Shared ReadOnly m_oStart As Type = GetType(AMConnect35.frmSplash).Assembly.GetType("AMConnect35.Start")
-
-    Public Sub New()
-        Handheld.Reset()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Handheld.StopDataWedge()
-    End Sub
 
     Private Shared Function GoodSettings(ByVal p_sServer As String) As Dictionary(Of String, String)
         Return New Dictionary(Of String, String) From {
