@@ -192,8 +192,11 @@ Public Module Handheld
         Throw New MissingMemberException(p_sName)
     End Function
 
-    Public Sub SetMember(ByVal p_oObject As Object, ByVal p_sName As String, ByVal p_oValue As Object)
-        DirectCast(p_oObject, Type).GetField(p_sName, BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, p_oValue)
+    ''' <summary>
+    ''' Sets a Private shared field, such as a module's.
+    ''' </summary>
+    Public Sub SetMember(ByVal p_oType As Type, ByVal p_sName As String, ByVal p_oValue As Object)
+        p_oType.GetField(p_sName, BindingFlags.Static Or BindingFlags.NonPublic).SetValue(Nothing, p_oValue)
     End Sub
 
     ''' <summary>
