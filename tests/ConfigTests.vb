@@ -41,7 +41,7 @@ Public Class ConfigTests
     <Fact>
     Public Sub Open_FileWithoutOsDelayOrAltDrive_LoadsDefaults()
         WriteSettings(m_sSettingsXml, New Dictionary(Of String, String) From {
-            {"Server", "rds01"}, {"User", "jsmith"}, {"Password", "pw"}, {"Domain", "CORP"}, {"AltDrive", ""}, {"MacAddress", "00-11-22-33-44-55"}})
+            {"Server", "rds01"}, {"User", "jsmith"}, {"Password", "pw"}, {"Domain", "CORP"}, {"MacAddress", "00-11-22-33-44-55"}})
 
         Dim oRows As Dictionary(Of String, String) = OpenAndRead()
 
@@ -71,7 +71,7 @@ Public Class ConfigTests
         Assert.Equal({"Settings successfully saved."}, oTexts)
         Dim oRow As DataRow = ReadSettings(m_sSettingsXml)
         Assert.Equal("Settings", oRow.Table.TableName)
-        Assert.Equal("secret", oRow("Password"))
+        Assert.DoesNotContain("secret", File.ReadAllText(m_sSettingsXml))
         Assert.Equal("3", oRow("Delay"))
         Dim oRows As Dictionary(Of String, String) = OpenAndRead()
         Assert.Equal("rds01:3390", oRows("txtServer"))
@@ -97,9 +97,11 @@ Public Class ConfigTests
                     oForm.Show()
                     Fill(oForm, sCase(0), sCase(1), sCase(2), sCase(3))
                     Click(oForm, "btnSave")
+                    Assert.False(oForm.IsDisposed, sCase(4))
+                    oForm.Close()
                 End Sub)
 
-            Assert.Equal({sCase(4), "Settings successfully saved."}, oTexts)
+            Assert.Equal({sCase(4)}, oTexts)
             Assert.False(File.Exists(m_sSettingsXml), sCase(4))
         Next
     End Sub

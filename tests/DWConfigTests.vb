@@ -6,6 +6,7 @@ Public Class DWConfigTests
     Private Const m_sSettingsXml As String = "/Application/DWSettings.xml"
     Private Const m_sLiveProfile As String = "/Windows/DataWedge/Config/Profiles/Default.xml"
     Private Const m_sStoredProfile As String = "/Application/DataWedgeStoredConfig/Profiles/Default.xml"
+    Private Shared m_bClosed As Boolean
 
     Private Shared Function OpenAndRead() As Dictionary(Of String, String)
         Dim oRows As Dictionary(Of String, String) = Nothing
@@ -23,7 +24,8 @@ Public Class DWConfigTests
                          RowControl(oForm, "txtBeepVol").Text = p_sBeepVol
                          RowControl(oForm, "txtInterChar").Text = p_sInterChar
                          Click(oForm, "btnSave")
-                         Assert.True(oForm.IsDisposed)
+                         m_bClosed = oForm.IsDisposed
+                         If Not m_bClosed Then oForm.Close()
                      End Sub, p_sAnswer)
     End Function
 
@@ -90,6 +92,7 @@ Public Class DWConfigTests
         Dim oTexts As List(Of String) = Save("Yes", "2500", "150", "2", "55")
 
         Assert.Equal({"This operation will replace any previous DataWedge settings." & vbCrLf & "Do you want to continue?", "Setting successfully saved."}, oTexts)
+        Assert.True(m_bClosed)
         Assert.Empty(DataWedgeProcesses())
         For Each sProfile As String In {m_sLiveProfile, m_sStoredProfile}
             Dim oProfile As Xml.Linq.XDocument = Xml.Linq.XDocument.Load(sProfile)
@@ -106,6 +109,7 @@ Public Class DWConfigTests
         Dim sProfile As String = File.ReadAllText(m_sLiveProfile)
 
         Save("No", "2500", "150", "2", "55")
+        Assert.True(m_bClosed)
 
         Assert.False(File.Exists(m_sSettingsXml))
         Assert.Equal(sProfile, File.ReadAllText(m_sLiveProfile))
@@ -122,8 +126,9 @@ Public Class DWConfigTests
         For Each sCase As String() In oCases
             Dim oTexts As List(Of String) = Save("Yes", sCase(0), sCase(1), sCase(2), sCase(3))
 
-            Assert.Equal(sCase(4), oTexts(1))
-            Assert.Equal("Setting successfully saved.", oTexts(2))
+            Assert.Equal(sCase(4), oTexts.Last())
+            Assert.Equal(2, oTexts.Count)
+            Assert.False(m_bClosed, sCase(4))
             Assert.False(File.Exists(m_sSettingsXml), sCase(4))
             Assert.Equal(sProfile, File.ReadAllText(m_sLiveProfile))
         Next

@@ -10,8 +10,15 @@ Public Class LauncherTests
 
     Private Shared Function GoodSettings(ByVal p_sServer As String) As Dictionary(Of String, String)
         Return New Dictionary(Of String, String) From {
-            {"Server", p_sServer}, {"User", "jsmith"}, {"Password", "secret"}, {"Domain", "CORP"}, {"AltDrive", "D"},
+            {"Server", p_sServer}, {"User", "jsmith"}, {"Password", ProtectedPassword("secret")}, {"Domain", "CORP"}, {"AltDrive", "D"},
             {"OS", "32 Bit"}, {"Delay", "3"}, {"MacAddress", "00-11-22-33-44-55"}}
+    End Function
+
+    ''' <summary>
+    ''' The password as the settings screen saves it, protected for this user.
+    ''' </summary>
+    Private Shared Function ProtectedPassword(ByVal p_sPassword As String) As String
+        Return Convert.ToBase64String(Security.Cryptography.ProtectedData.Protect(Text.Encoding.UTF8.GetBytes(p_sPassword), Nothing, Security.Cryptography.DataProtectionScope.CurrentUser))
     End Function
 
     ''' <summary>
@@ -123,8 +130,11 @@ Public Class LauncherTests
     End Sub
 
     <Fact>
-    Public Sub Launcher_WithInvalidDeviceId_WritesTheRegistryThenStops()
+    Public Sub Launcher_WithOlderFileAndInvalidDeviceId_WritesTheRegistryThenStops()
+        ' A file saved before the password was protected, and without a Delay.
         Dim oSettings As Dictionary(Of String, String) = GoodSettings("rds02")
+        oSettings("Password") = "secret"
+        oSettings.Remove("Delay")
         oSettings("MacAddress") = "Invalid"
         WriteSettings(m_sSettingsXml, oSettings)
 
@@ -132,12 +142,15 @@ Public Class LauncherTests
 
         Assert.StartsWith("Unable to locate the DeviceID.", oTexts.Single())
         Assert.Equal("rds02", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\autoRDP", "Computer", Nothing))
+        Assert.Equal("secret", Microsoft.Win32.Registry.GetValue("HKEY_LOCAL_MACHINE\Software\autoRDP", "Password", Nothing))
         Assert.False(File.Exists(m_sRdp))
     End Sub
 
     <Fact>
     Public Sub Launcher_WithDataWedgeMissing_InstallsItAndOffersTheRemoteDesktop()
         Directory.Delete("/Windows/DataWedge", True)
+        ' An earlier install attempt left the cab in \Windows.
+        File.WriteAllText("/Windows/datawedge.cab", String.Empty)
         WriteSettings(m_sSettingsXml, GoodSettings("rds01"))
         Dim oTexts As List(Of String) = Nothing
 

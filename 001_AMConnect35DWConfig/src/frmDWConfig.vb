@@ -72,17 +72,18 @@ Public Class frmDWConfig
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        Dim bValid As Boolean = True
         Try
             If MsgBox("This operation will replace any previous DataWedge settings." & vbCrLf & "Do you want to continue?", MsgBoxStyle.Exclamation + MsgBoxStyle.YesNo, "Warning") = MsgBoxResult.Yes Then
-                ActionSave()
-                MsgBox("Setting successfully saved.", MsgBoxStyle.Information, m_sVersion)
+                bValid = ActionSave()
+                If bValid Then MsgBox("Setting successfully saved.", MsgBoxStyle.Information, m_sVersion)
             End If
         Catch ex As Exception
             MsgBox("Error while attempting to save." & vbCrLf & ex.ToString, MsgBoxStyle.Critical, m_sVersion)
         Finally
-            ' This runs in Finally, so the form closes after Yes, No, a validation stop or an
-            ' error.
-            btnCancel_Click(sender, e)
+            ' This runs in Finally, so the form closes after Yes, No or an error. A validation
+            ' stop leaves it open to correct the input.
+            If bValid Then btnCancel_Click(sender, e)
         End Try
     End Sub
     
@@ -156,7 +157,8 @@ Public Class frmDWConfig
             oDataWedge = New DataWedgeLib.DataWedgeAPIClass
 
             ' Stop is sent again once a second until status reads 0. There is no attempt limit, so
-            ' this call returns only when the service reports stopped or the API throws.
+            ' this call returns only when the service reports stopped. When the API throws, the
+            ' error is shown and rethrown so that no profile is written under the running service.
             While oDataWedge.status <> 0
                 oDataWedge.Stop()
                 System.Threading.Thread.Sleep(1000)
@@ -164,6 +166,7 @@ Public Class frmDWConfig
         Catch ex As Exception
             Cursor.Current = Cursors.Default
             MsgBox("Error stoping DataWedge: " & ex.Message, MsgBoxStyle.Critical, m_sVersion)
+            Throw New Exception("StopDataWedge() unable to complete operation.", ex)
         Finally
             Cursor.Current = Cursors.Default
         End Try
@@ -197,27 +200,27 @@ Public Class frmDWConfig
         End Try
     End Sub
 
-    Private Sub ActionSave()
+    Private Function ActionSave() As Boolean
 
         ' Only empty text is rejected. Values are passed to the profile exactly as typed.
         If DetailView1.Items("txtBeepFreq").Text = String.Empty Then
             MessageBox.Show("Please specify a Beep Frequency", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Exit Sub
+            Return False
         End If
 
         If DetailView1.Items("txtBeepTime").Text = String.Empty Then
             MessageBox.Show("Please specify a Beep Time", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Exit Sub
+            Return False
         End If
 
         If DetailView1.Items("txtBeepVol").Text = String.Empty Then
             MessageBox.Show("Please specify a Beep Volume", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Exit Sub
+            Return False
         End If
 
         If DetailView1.Items("txtInterChar").Text = String.Empty Then
             MessageBox.Show("Please specify an Interchar Delay", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Exit Sub
+            Return False
         End If
 
         Try
@@ -242,7 +245,8 @@ Public Class frmDWConfig
         Catch ex As Exception
             Throw New Exception("ActionSave() unable to complete operation.", ex)
         End Try
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
     ''' When p_bOverrideConfig is False, nothing is written.

@@ -81,13 +81,15 @@ Public Class frmConfig
     End Sub
 
     Private Sub btnSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSave.Click
+        Dim bValid As Boolean = True
         Try
-            Me.ActionSave()
-            MsgBox("Settings successfully saved.", MsgBoxStyle.Information, m_sVersion)
+            bValid = Me.ActionSave()
+            If bValid Then MsgBox("Settings successfully saved.", MsgBoxStyle.Information, m_sVersion)
         Catch ex As Exception
             MsgBox("Error while attempting to save." & ControlChars.CrLf & ex.ToString, MsgBoxStyle.Critical)
         Finally
-            btnCancel_Click(sender, e)
+            'A validation stop leaves the screen open to correct the input
+            If bValid Then btnCancel_Click(sender, e)
         End Try
     End Sub
 
@@ -115,22 +117,22 @@ Public Class frmConfig
         Me.Close()
     End Sub
 
-    Private Sub ActionSave()
+    Private Function ActionSave() As Boolean
         If DetailView1.Items("txtServer").Text = "" Then
             MessageBox.Show("Please specify a Server", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Return
+            Return False
         End If
         If DetailView1.Items("txtUser").Text = "" Then
             MessageBox.Show("Please specify a User", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Return
+            Return False
         End If
         If DetailView1.Items("txtPassword").Text = "" Then
             MessageBox.Show("Please specify a Password", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Return
+            Return False
         End If
         If DetailView1.Items("txtPassword").Text <> DetailView1.Items("txtRPassword").Text Then
             MessageBox.Show("Passwords do not match", m_sVersion, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1)
-            Return
+            Return False
         End If
         'THESE ARE NOT USED ANYMORE!!! leave them for now 
 
@@ -145,8 +147,8 @@ Public Class frmConfig
         Catch ex As Exception
             Throw New Exception("ActionSave() unable to complete operation.", ex)
         End Try
-
-    End Sub
+        Return True
+    End Function
 
     Public Sub WriteSettings() 'Public to use for unit and scenario testing
         Dim ds As DataSet = Nothing
@@ -172,7 +174,7 @@ Public Class frmConfig
             dr = ds.Tables(0).NewRow
             dr("Server") = DetailView1.Items("txtServer").Text
             dr("User") = DetailView1.Items("txtUser").Text
-            dr("Password") = DetailView1.Items("txtPassword").Text
+            dr("Password") = ProtectPassword(DetailView1.Items("txtPassword").Text)
             dr("Domain") = DetailView1.Items("txtDomain").Text
             dr("AltDrive") = DetailView1.Items("txtAltDrive").Text
             dr("OS") = DetailView1.Items("txtOS").Text
@@ -208,7 +210,7 @@ Public Class frmConfig
             If (adapts.Count > 0) Then
                 For i = 0 To adapts.Count - 1
                     'added ethernet for W7 phones
-                    If Not BitConverter.ToString(adapts(i).MacAddress) = "00-00-00-00-00-00-00-00" And Not adapts(i).CurrentIpAddress.ToString = "0.0.0.0" And (adapts(i).Type = AdapterType.Ethernet Or (adapts(i).Type = AdapterType.Wireless And Environment.OSVersion.Version.Major = 7)) Then
+                    If Not BitConverter.ToString(adapts(i).MacAddress) = "00-00-00-00-00-00" And Not adapts(i).CurrentIpAddress.ToString = "0.0.0.0" And (adapts(i).Type = AdapterType.Ethernet Or (adapts(i).Type = AdapterType.Wireless And Environment.OSVersion.Version.Major = 7)) Then
 
                         sMacAddress = BitConverter.ToString(adapts(i).MacAddress)
                     End If
@@ -223,6 +225,20 @@ Public Class frmConfig
             Throw New Exception("GetMacAddress() unable to complete operation.", ex)
         End Try
         Return sMacAddress
+    End Function
+
+    'The password is kept in the settings file protected for this user (DPAPI)
+    Private Function ProtectPassword(ByVal p_sPassword As String) As String
+        Return Convert.ToBase64String(System.Security.Cryptography.ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(p_sPassword), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+    End Function
+
+    'A file saved before the password was protected holds it as typed
+    Private Function UnprotectPassword(ByVal p_sPassword As String) As String
+        Try
+            Return System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(p_sPassword), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As Exception
+            Return p_sPassword
+        End Try
     End Function
 
     Private Sub ActionLoad()
@@ -245,6 +261,12 @@ Public Class frmConfig
                 If IsNothing(ds.Tables(0).Columns("Delay")) Then
                     ds.Tables(0).Columns.Add("Delay")
                 End If
+                If IsNothing(ds.Tables(0).Columns("AltDrive")) Then
+                    ds.Tables(0).Columns.Add("AltDrive")
+                End If
+                If IsNothing(ds.Tables(0).Columns("MacAddress")) Then
+                    ds.Tables(0).Columns.Add("MacAddress")
+                End If
 
                 If IsNothing(ds.Tables(0).Columns("BeepFreq")) Then
                     ds.Tables(0).Columns.Add("BeepFreq")
@@ -262,8 +284,8 @@ Public Class frmConfig
                 dr = ds.Tables(0).Rows(0) 'Use First row
                 DetailView1.Items("txtServer").Text = CStr(dr("Server"))
                 DetailView1.Items("txtUser").Text = CStr(dr("User"))
-                DetailView1.Items("txtPassword").Text = CStr(dr("Password"))
-                DetailView1.Items("txtRPassword").Text = CStr(dr("Password"))
+                DetailView1.Items("txtPassword").Text = UnprotectPassword(CStr(dr("Password")))
+                DetailView1.Items("txtRPassword").Text = UnprotectPassword(CStr(dr("Password")))
                 DetailView1.Items("txtDomain").Text = CStr(dr("Domain"))
                 If dr("AltDrive").ToString = "" Then
                     DetailView1.Items("txtAltDrive").Text = "C"

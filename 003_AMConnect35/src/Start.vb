@@ -167,7 +167,7 @@ Module Start
             Dim sUser As String = CStr(oDataRow.Item("User"))
 
             sCurrentSection = "2.14"
-            Dim sPassword As String = CStr(oDataRow.Item("Password"))
+            Dim sPassword As String = UnprotectPassword(CStr(oDataRow.Item("Password")))
 
             sCurrentSection = "2.15"
             Dim sDomain As String = CStr(oDataRow.Item("Domain"))
@@ -181,9 +181,9 @@ Module Start
             Dim sOS As String = oDataRow("OS").ToString()
 
             sCurrentSection += ".1"
-            ' CInt needs a numeric value here. An empty, DBNull or non-numeric Delay cell throws
-            ' InvalidCastException and ends startup with Error Point "2.17.1".
-            m_iSplashDelay = CInt(oDataRow.Item("Delay"))
+            ' An empty or DBNull Delay cell gives 3, the settings screen's default. A non-numeric
+            ' one throws InvalidCastException and ends startup with Error Point "2.17.1".
+            m_iSplashDelay = CInt(If(oDataRow("Delay").ToString() = "", "3", oDataRow.Item("Delay")))
 
             sCurrentSection = "2.18"
             m_sMacAddress = CStr(oDataRow.Item("MacAddress"))
@@ -290,8 +290,11 @@ Module Start
 
             ' Adds the Auth. Level 
             sError = "4"
-            ' OpenSubKey returns Nothing when the key is missing, which makes this line throw and
-            ' the message show step 4. Steps 5 to 7 are then skipped.
+            ' OpenSubKey does not create keys, so the client's key is created first when absent;
+            ' otherwise this step would throw and steps 5 to 7 would be skipped.
+            If (Registry.LocalMachine.OpenSubKey("Software\Microsoft\Terminal Server Client", True) Is Nothing) Then
+                Registry.LocalMachine.CreateSubKey("Software\Microsoft\Terminal Server Client")
+            End If
             Registry.LocalMachine.OpenSubKey("Software\Microsoft\Terminal Server Client", True).SetValue("AuthenticationLevelOverride", 0, RegistryValueKind.DWord)
 
             ' Allow passwords to be saved
@@ -502,7 +505,7 @@ Module Start
                 ' Loop through all the adapters size
                 For iCount = 0 To oNetAdapters.Count - 1
                     ' Lets check the current Mac address
-                    If (BitConverter.ToString(oNetAdapters(iCount).MacAddress) <> "00-00-00-00-00-00-00-00" And _
+                    If (BitConverter.ToString(oNetAdapters(iCount).MacAddress) <> "00-00-00-00-00-00" And _
                         oNetAdapters(iCount).CurrentIpAddress.ToString() <> "0.0.0.0" And _
                         oNetAdapters(iCount).Type = AdapterType.Ethernet) Then
                         ' There is no Exit For, so when several adapters qualify the last one
@@ -523,6 +526,18 @@ Module Start
         End Try
 
         Return sResult
+    End Function
+
+    ''' <summary>
+    ''' The settings screen keeps the password protected for this user (DPAPI). A file saved before
+    ''' that holds it as typed, and is used as it is.
+    ''' </summary>
+    Private Function UnprotectPassword(ByVal p_sPassword As String) As String
+        Try
+            Return System.Text.Encoding.UTF8.GetString(System.Security.Cryptography.ProtectedData.Unprotect(Convert.FromBase64String(p_sPassword), Nothing, System.Security.Cryptography.DataProtectionScope.CurrentUser))
+        Catch ex As Exception
+            Return p_sPassword
+        End Try
     End Function
 
     ' v.158 - Phase 1
@@ -555,9 +570,8 @@ Module Start
 
                             ' Copy the CAB File onto the radio
                             sError = "3.3.1"
-                            ' File.Copy without overwrite throws if the cab already exists under
-                            ' \windows. That ends in Main's catch with step "3.3.1".
-                            File.Copy("\application\datawedge.cab", "\windows\datawedge.cab")
+                            ' A cab left under \windows by an earlier attempt is overwritten.
+                            File.Copy("\application\datawedge.cab", "\windows\datawedge.cab", True)
 
                             ' Start the installation
                             sError = "3.3.2"
