@@ -285,7 +285,7 @@ Public Class frmConfig
                 DetailView1.Items("txtServer").Text = CStr(dr("Server"))
                 DetailView1.Items("txtUser").Text = CStr(dr("User"))
                 DetailView1.Items("txtPassword").Text = UnprotectPassword(CStr(dr("Password")))
-                DetailView1.Items("txtRPassword").Text = UnprotectPassword(CStr(dr("Password")))
+                DetailView1.Items("txtRPassword").Text = DetailView1.Items("txtPassword").Text
                 DetailView1.Items("txtDomain").Text = CStr(dr("Domain"))
                 If dr("AltDrive").ToString = "" Then
                     DetailView1.Items("txtAltDrive").Text = "C"
