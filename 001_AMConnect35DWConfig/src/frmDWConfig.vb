@@ -175,7 +175,6 @@ Public Class frmDWConfig
     Private Sub StartDataWedge(ByVal p_sDataWedgePathWithExecutable As String)
         Dim oProcessEntry As OpenNETCF.ToolHelp.ProcessEntry = Nothing
         Dim bIsRunning As Boolean = False
-        Dim iLoopProcessCAnnot As Integer = 1
         Try
 
             For Each oProcessEntry In OpenNETCF.ToolHelp.ProcessEntry.GetProcesses()

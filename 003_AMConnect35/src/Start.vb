@@ -232,7 +232,6 @@ Module Start
             Application.Exit()
         Catch ex As Exception
             ' Error accured in the subroutine
-            Dim oError As Exception = ex.InnerException
             ' For example "2.14" means reading Password failed. Exceptions rethrown by
             ' DataWedgeCustomizationLogic arrive here with their own step inside the message.
             MsgBox("Error Starting Up: " & ex.Message & vbCrLf & "Error Point: " & sCurrentSection, MsgBoxStyle.Critical, m_sVersion)
@@ -279,7 +278,6 @@ Module Start
             ' line of the connection file.
             If (p_sServer.Contains(":")) Then
                 ' Remove the Port No from Server name
-                sServerComponents = Nothing
                 sServerComponents = p_sServer.Split(":"c)
                 sServerNoPort = sServerComponents(0)
             Else
@@ -474,8 +472,6 @@ Module Start
     End Sub
 
     Public Sub LoginOld()
-        Dim sPath As String = String.Empty
-
         Try
             ' Fixed path to the Remote Desktop client, started with no arguments.
             System.Diagnostics.Process.Start("\windows\wpctsc.exe", "")
@@ -987,8 +983,6 @@ Module Start
         ' here and not rethrown, so Main still goes on to Login.
         Dim oProcess As ProcessEntry = Nothing
         Dim bDataWedgeAlreadyStarted As Boolean = False
-
-        Dim intForLoop As Integer = 1
 
         Try
             ' Iterate through all processes
