@@ -320,7 +320,7 @@ Public Class frmDWConfig
             ' Sub-step markers 3.1 to 3.3 appear in the wrapped exception message and show which
             ' folder check failed.
             sCheckTag = "3.1"
-            If System.IO.File.Exists("\Windows\DataWedge\DataWedge.exe") Then
+            If System.IO.File.Exists(m_sDatawedgeForCE6PathWindows & m_sDataWedgeExecutableFile) Then
                 bReturnValue = True
                 p_sDataWedgeLocationFound = m_sDatawedgeForCE6PathWindows
                 Return bReturnValue
@@ -329,7 +329,7 @@ Public Class frmDWConfig
                 p_sDataWedgeLocationFound = String.Empty
             End If
             sCheckTag = "3.2"
-            If System.IO.File.Exists("\Application\DataWedge\DataWedge.exe") Then
+            If System.IO.File.Exists(m_sDatawedgeForCE6PathApplication & m_sDataWedgeExecutableFile) Then
                 bReturnValue = True
                 p_sDataWedgeLocationFound = m_sDatawedgeForCE6PathApplication
                 Return bReturnValue
@@ -338,7 +338,7 @@ Public Class frmDWConfig
                 p_sDataWedgeLocationFound = String.Empty
             End If
             sCheckTag = "3.3"
-            If System.IO.File.Exists("\Program Files\DataWedge\DataWedge.exe") Then
+            If System.IO.File.Exists(m_sDatawedgeForCE6PathProgram & m_sDataWedgeExecutableFile) Then
                 bReturnValue = True
                 p_sDataWedgeLocationFound = m_sDatawedgeForCE6PathProgram
                 Return bReturnValue
