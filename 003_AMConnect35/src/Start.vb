@@ -675,8 +675,8 @@ Module Start
     ''' </summary>
     Private Function CheckDataWedgeXmlConfigFile(ByVal p_sSettingsFileWithPath As String) As Boolean
         Dim oXmlFile As System.Xml.XmlDocument = New System.Xml.XmlDocument()
-        Dim nodes As Object
-        Dim attributeNode As System.Xml.XmlElement
+        Dim oInterCharNodes As System.Xml.XmlNodeList
+        Dim oInterCharElement As System.Xml.XmlElement
 
         Dim sTextNode As String = String.Empty
 
@@ -685,12 +685,12 @@ Module Start
         Try
             oXmlFile.Load(p_sSettingsFileWithPath)
 
-            nodes = oXmlFile.GetElementsByTagName("InterChar")
+            oInterCharNodes = oXmlFile.GetElementsByTagName("InterChar")
 
             ' Each pass overwrites sTextNode, so only the last InterChar element counts.
-            For Each attributeNode In nodes
+            For Each oInterCharElement In oInterCharNodes
                 ' Keep reading with the values
-                sTextNode = attributeNode.InnerText
+                sTextNode = oInterCharElement.InnerText
             Next
 
             ' Lets check if the values are the same
